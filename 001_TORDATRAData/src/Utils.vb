@@ -28,4 +28,15 @@ Public Enum BBDDType
     EXCEL_OLEDB = 41
     TEXT_ODBC = 50
     TEXT_OLEDB = 51
+    MSACCESS_ODBC = 30
+    MSACCESS_OLEDB = 31
+    MSEXCEL_ODBC = 40
+    MSEXCEL_OLEDB = 41
+    MSTEXT_ODBC = 50
+    MSTEXT_OLEDB = 51
+    ' Provider family, the last digit of each type (DBType Mod 10).
+    OdbcAPI = 0
+    OleDb = 1
+    Sql_Oracle_Net = 2
+    Files = 3
 End Enum

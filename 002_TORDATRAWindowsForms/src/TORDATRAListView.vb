@@ -904,7 +904,7 @@ Public Class TORDATRAListView
     ''' <param name="key">Clave de referencia de la columna si es una cadena el nombre de la columna o su indice si es un Número</param>
     ''' <param name="valueIn"></param>
     ''' <remarks></remarks>
-    Public Sub AddEditor(ByVal key As Object, ByVal valueIn As Object, ByVal valuePropertyName As String, ByVal keyPropertyName As String)
+    Public Sub AddEditor(ByVal key As Object, ByVal valueIn As Object, Optional ByVal valuePropertyName As String = "Text", Optional ByVal keyPropertyName As String = "")
         Dim ol As TORDATRAColumnHeader
         ' key is a column name or an index. The column must have been created as a
         ' TORDATRAColumnHeader.
