@@ -385,9 +385,10 @@ Public Class TORDATRAListView
                     If Not IsNothing(keyColumnNames) Then stKey = keyColumnNames(i)
                     oColH = New TORDATRAColumnHeader(stText)
                     If Not IsNothing(valueColumnNames(i)) Then oColH.ValueColumnName = valueColumnNames(i)
+                    If Not IsNothing(stKey) Then oColH.KeyColumnName = stKey
                     oColH.TextAlign = HorizontalAlignment.Left
-                    If Not IsNothing(editors(i)) Then oColH.Editor = editors(i)
                     Me.Columns.Add(oColH)
+                    If Not IsNothing(editors(i)) Then Me.AddEditor(i, editors(i))
                 Next
                 If Not hAligns Is Nothing Then Me.SetColumnsHAligns(hAligns)
                 If Not widthPercents Is Nothing Then Me.SetColumnsWidths(widthPercents)
@@ -1172,6 +1173,7 @@ Public Class TORDATRAListView
                 Me.SelectedItems(0).ImageIndex = 0
             End If
             _SelectedItemIndex = Me.SelectedItems(0).Index
+            Me.Items(_SelectedItemIndex).EnsureVisible()
         Else
             If _SelectedItemIndex > -1 Then
                 Dim Ite As TORDATRAListViewItem
@@ -1183,7 +1185,6 @@ Public Class TORDATRAListView
             End If
         End If
         Me.Refresh()
-        Me.Items(_SelectedItemIndex).EnsureVisible()
     End Sub
 #End Region
 #Region "Métodos de Obtención de datos"
