@@ -45,4 +45,20 @@ Public Class TesterTests
             Assert.All(lv.Items.Cast(Of ListViewItem), Sub(i) Assert.Equal("Added", i.SubItems(estado).Text))
         End Using
     End Sub
+
+    <Fact> Public Sub DeleteRemovesTheLastAMiddleAndAPendingRow()
+        Using f = Cargar()
+            Dim lv = CType(f.Controls("TordatraListView1"), TORDATRAListView)
+            Dim delete = CType(f.Controls("btn_delete"), Button)
+            lv.Items(5).Selected = True
+            delete.PerformClick()
+            lv.Items(2).Selected = True
+            delete.PerformClick()
+            CType(f.Controls("btn_Add"), Button).PerformClick()
+            Assert.Equal(4, lv.NewItemIndex)
+            delete.PerformClick()
+            Assert.Equal({"0", "1", "3", "4"}, lv.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text).ToArray())
+            Assert.False(lv.ItemNoFinalizado)
+        End Using
+    End Sub
 End Class
