@@ -1136,6 +1136,10 @@ Public Class TORDATRAListView
                         Me.Items(_SubItemEditado.ItemIndex).ImageIndex = 1
                         Me.ColocarControl()
                         _ControlEditor.Visible = True
+                        ' Taken out and added again once shown: Mono does not draw a child that
+                        ' was added hidden and shown later.
+                        Me.Controls.Remove(control.Editor)
+                        Me.Controls.Add(control.Editor)
                         ' The value is loaded after the editor is positioned and shown, and before
                         ' focus, so the editor opens holding the cell's current value.
                         Me.ValorListaToEditor()
