@@ -1,5 +1,3 @@
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 ''' <summary>
 ''' The Tester's own jobs, driven through its buttons as a user clicks them.
 ''' </summary>

@@ -1,0 +1,107 @@
+Imports System.Reflection
+
+''' <summary>
+''' In-place editing and BuscarItem(text, flags), through the user32 stand-in, on the Tester's list.
+''' </summary>
+Public Class EditTests
+    Private Const Instance As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+
+    ''' <summary>Clicks the cell with the right button as a user does (the press focuses the list and
+    ''' selects the row) and returns the editor shown, or Nothing.</summary>
+    Private Shared Function Edit(lv As TORDATRAListView, row As Integer, column As Integer) As Control
+        Dim cell = lv.Items(row).SubItems(column).Bounds
+        lv.Focus()
+        lv.Items(row).Selected = True
+        GetType(Control).GetMethod("OnMouseUp", Instance).Invoke(lv, {New MouseEventArgs(MouseButtons.Right, 1, cell.X + 5, cell.Y + 5, 0)})
+        Return lv.Controls.Cast(Of Control).SingleOrDefault(Function(c) c.Visible)
+    End Function
+
+    Private Shared Sub PressEnter(editor As Control)
+        GetType(Control).GetMethod("OnKeyDown", Instance).Invoke(editor, {New KeyEventArgs(Keys.Enter)})
+    End Sub
+
+    Private Shared Function List(f As Form) As TORDATRAListView
+        Return CType(f.Controls("TordatraListView1"), TORDATRAListView)
+    End Function
+
+    <Fact> Public Sub TextBoxAndDateTimePickerEditsGoBackIntoTheCell()
+        Using f = TesterTests.Cargar()
+            Dim lv = List(f)
+            Dim editor = Edit(lv, 2, 1)
+            Assert.IsType(Of TextBox)(editor)
+            Assert.Equal("2", editor.Text)
+            editor.Text = "77"
+            PressEnter(editor)
+            Assert.Equal("77", lv(2, 1))
+            Assert.True(lv.IsModified)
+            Assert.Equal(DataRowState.Modified, lv.ToDataTable(False, True).Rows(2).RowState)
+            Dim picker = CType(Edit(lv, 3, 4), DateTimePicker)
+            picker.Value = #1/2/2030#
+            PressEnter(picker)
+            Assert.Equal(#1/2/2030#, lv.CellValue(3, 4))
+        End Using
+    End Sub
+
+    <Fact> Public Sub CancelInEdicionFinalizadaKeepsTheOldValue()
+        Using f = TesterTests.Cargar()
+            Dim lv = List(f)
+            AddHandler lv.EdicionFinalizada, Sub(s, e) e.Cancel = True
+            Dim editor = Edit(lv, 1, 1)
+            editor.Text = "x"
+            PressEnter(editor)
+            Assert.Equal("1", lv(1, 1))
+        End Using
+    End Sub
+
+    <Fact> Public Sub CancelInEdicionIniciadaOpensNoEditor()
+        Using f = TesterTests.Cargar()
+            Dim lv = List(f)
+            AddHandler lv.EdicionIniciada, Sub(s, e) e.Cancel = True
+            Assert.Null(Edit(lv, 1, 1))
+        End Using
+    End Sub
+
+    <Fact> Public Sub NewRowIsAcceptedOnceCells0124HoldValues()
+        Using f = TesterTests.Cargar()
+            Dim lv = List(f)
+            CType(f.Controls("btn_Add"), Button).PerformClick()
+            For Each column In {0, 1, 2}
+                Dim editor = Edit(lv, 6, column)
+                If column = 2 Then CType(editor, ComboBox).SelectedItem = "C" Else editor.Text = "7"
+                PressEnter(editor)
+            Next
+            Assert.Equal("7.70 €", lv(6, 0))
+            Assert.Equal("C", lv.CellValue(6, 2))
+            Assert.True(lv.ItemNoFinalizado)
+            Assert.Equal(2, lv.Items(6).ImageIndex)
+            PressEnter(Edit(lv, 6, 4))
+            Assert.False(lv.ItemNoFinalizado)
+            Assert.Equal(-1, lv.Items(6).ImageIndex)
+            Assert.True(lv.IsModified)
+        End Using
+    End Sub
+
+    <Fact> Public Sub EditorGivenToSetColumnsCommits()
+        Using f As New Form, lv As New TORDATRAListView With {.Editable = True}
+            f.Controls.Add(lv)
+            f.Show()
+            lv.SetColumns({"a", "b"}, {"a", "b"}, editors:={Nothing, New TextBox})
+            lv.SetItemData("x,y")
+            Dim editor = Edit(lv, 0, 1)
+            editor.Text = "z"
+            PressEnter(editor)
+            Assert.Equal("z", lv(0, 1))
+        End Using
+    End Sub
+
+    <Fact> Public Sub BuscarItemFindsByPrefixOrByColumnText()
+        Using f = TesterTests.Cargar()
+            Dim lv = List(f)
+            Assert.Equal(1, lv.BuscarItem("1.1", TORDATRAListView.FindItemFlags.StartsWith))
+            Assert.Equal(-1, lv.BuscarItem("9", TORDATRAListView.FindItemFlags.StartsWith))
+            Assert.Equal(2, lv.BuscarItem("C", 2))
+            Assert.Equal(-1, lv.BuscarItem("c", 2))
+            Assert.Throws(Of Exception)(Function() lv.BuscarItem("C", 20))
+        End Using
+    End Sub
+End Class
