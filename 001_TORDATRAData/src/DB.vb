@@ -195,7 +195,7 @@ Public Function Exec(ByVal Sentencia As String) As DataSet
 End Function
 Public Function Exec(ByVal Sentencias() As String, Optional ByVal transactional As Boolean = False) As DataSet()
     Dim DS As New DataSet
-    Dim DSRes(Sentencias.Length) As DataSet
+    Dim DSRes(Sentencias.Length - 1) As DataSet
     Dim Tran As Object = Nothing
     Dim Conn As Object = Nothing
     Dim Comm As Object = Nothing
@@ -206,7 +206,7 @@ Public Function Exec(ByVal Sentencias() As String, Optional ByVal transactional 
             Conn.open()
             Comm.commandtype = CommandType.Text
             If transactional Then
-                Tran = Conn.BeginTransaction(IsolationLevel.Chaos)
+                Tran = Conn.BeginTransaction(IsolationLevel.ReadCommitted)
                 Comm.Transaction = Tran
             End If
             Dim t, total As Integer
