@@ -1427,6 +1427,9 @@ Public Class TORDATRAListView
                 psd.Document = pd
                 psd.PageSettings.Landscape = True
                 '--CONFIGURANDO LA CLASE PARA VISTA PREVIA DE IMPRESIÓN
+                ' Mono's print dialog leaves a status controller on the document, and its preview
+                ' only installs its own controller when none is set.
+                pd.PrintController = New StandardPrintController()
                 ppd.Document = pd
                 ppd.StartPosition = FormStartPosition.CenterScreen
                 ppd.WindowState = FormWindowState.Maximized
