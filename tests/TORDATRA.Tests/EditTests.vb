@@ -20,6 +20,13 @@ Public Class EditTests
         GetType(Control).GetMethod("OnKeyDown", Instance).Invoke(editor, {New KeyEventArgs(Keys.Enter)})
     End Sub
 
+    ''' <summary>Opens the cell's editor, types the text into it and presses Enter.</summary>
+    Private Shared Sub TypeInto(lv As TORDATRAListView, row As Integer, column As Integer, text As String)
+        Dim editor = Edit(lv, row, column)
+        editor.Text = text
+        PressEnter(editor)
+    End Sub
+
     Private Shared Function List(f As Form) As TORDATRAListView
         Return CType(f.Controls("TordatraListView1"), TORDATRAListView)
     End Function
@@ -46,9 +53,7 @@ Public Class EditTests
         Using f = TesterTests.Cargar()
             Dim lv = List(f)
             AddHandler lv.EdicionFinalizada, Sub(s, e) e.Cancel = True
-            Dim editor = Edit(lv, 1, 1)
-            editor.Text = "x"
-            PressEnter(editor)
+            TypeInto(lv, 1, 1, "x")
             Assert.Equal("1", lv(1, 1))
         End Using
     End Sub
@@ -65,11 +70,11 @@ Public Class EditTests
         Using f = TesterTests.Cargar()
             Dim lv = List(f)
             CType(f.Controls("btn_Add"), Button).PerformClick()
-            For Each column In {0, 1, 2}
-                Dim editor = Edit(lv, 6, column)
-                If column = 2 Then CType(editor, ComboBox).SelectedItem = "C" Else editor.Text = "7"
-                PressEnter(editor)
-            Next
+            TypeInto(lv, 6, 0, "7")
+            TypeInto(lv, 6, 1, "7")
+            Dim combo = CType(Edit(lv, 6, 2), ComboBox)
+            combo.SelectedItem = "C"
+            PressEnter(combo)
             Assert.Equal("7.70 €", lv(6, 0))
             Assert.Equal("C", lv.CellValue(6, 2))
             Assert.True(lv.ItemNoFinalizado)
@@ -87,9 +92,7 @@ Public Class EditTests
             f.Show()
             lv.SetColumns({"a", "b"}, {"a", "b"}, editors:={Nothing, New TextBox})
             lv.SetItemData("x,y")
-            Dim editor = Edit(lv, 0, 1)
-            editor.Text = "z"
-            PressEnter(editor)
+            TypeInto(lv, 0, 1, "z")
             Assert.Equal("z", lv(0, 1))
         End Using
     End Sub
