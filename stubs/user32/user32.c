@@ -3,7 +3,6 @@
    Mono's embedding API, which the mono executable exports. */
 #define _GNU_SOURCE
 #include <dlfcn.h>
-#include <stdio.h>
 #include <string.h>
 
 void *mono_domain_get(void);
