@@ -855,8 +855,9 @@ Public Class TORDATRAListView
         Dim teniaHs As Boolean = HasVerticalScroll(Me)
         Me.Items.Clear()
         If _Editing Then FinalizarEdicion(False)
-        ' Clearing the items also drops any pending new row.
+        ' Clearing the items also drops any pending new row and the remembered selection.
         _NewItemIndex = -1
+        _SelectedItemIndex = -1
         Me.MantenerColumnas(teniaHs)
     End Sub
     ''' <summary>

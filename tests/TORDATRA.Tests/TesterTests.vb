@@ -13,6 +13,8 @@ Public Class TesterTests
     <Fact> Public Sub CargarShowsFormattedTextAndKeepsRawValues()
         Using f = Cargar()
             Dim lv = CType(f.Controls("TordatraListView1"), TORDATRAListView)
+            CType(f.Controls("btn_Add"), Button).PerformClick()
+            CType(f.Controls("Button1"), Button).PerformClick()
             Assert.Equal(8, lv.Columns.Count)
             Assert.Equal(6, lv.Items.Count)
             Assert.Equal("0.00 €", lv.CellText(0, 0))
