@@ -1113,7 +1113,7 @@ Public Class TORDATRAListView
             Dim p As Point
             If _Editing Then FinalizarEdicion(False)
             _SubItemEditado = GetListViewSubItem(Me, New Point(e.X, e.Y))
-            If _SubItemEditado.ItemIndex <> Me.SelectedItems(0).Index Then
+            If _SubItemEditado.SubItemIndex <> -1 AndAlso _SubItemEditado.ItemIndex <> Me.SelectedItems(0).Index Then
                 Me.SelectedItems(0).ImageIndex = -1
                 Me.Items(_SubItemEditado.ItemIndex).Selected = True
             End If
@@ -1816,7 +1816,7 @@ Public Class TORDATRAListView
         ' In this case rc holds subitem 1's rectangle, so column 0 is rebuilt just to its left.
         ' Example: subitem 1 at left 120 with column 0 width 120 gives column 0 from 0 to 120.
         ' With a single column, rc already came from GetItemRect and is left as is.
-        If cs.SubItemIndex = 0 And item.SubItems.Count > 1 Then
+        If cs.SubItemIndex = 0 AndAlso item.SubItems.Count > 1 Then
             rc.left = rc.left - Me.Columns(0).Width
             rc.right = rc.left + Me.Columns(0).Width
         End If

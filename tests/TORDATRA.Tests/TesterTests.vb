@@ -59,6 +59,9 @@ Public Class TesterTests
             delete.PerformClick()
             Assert.Equal({"0", "1", "3", "4"}, lv.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text).ToArray())
             Assert.False(lv.ItemNoFinalizado)
+            Dim onMouseUp = GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            onMouseUp.Invoke(lv, {New MouseEventArgs(MouseButtons.Right, 1, 5, lv.ClientSize.Height - 5, 0)})
+            Assert.DoesNotContain(lv.Controls.Cast(Of Control), Function(c) c.Visible)
         End Using
     End Sub
 End Class
