@@ -799,6 +799,8 @@ Public Class TORDATRAListView
                 header = CType(Me.Columns(i), TORDATRAColumnHeader)
                 itmNew.SubItems.Add(New TORDATRAListViewSubItem(Nothing, Nothing, header.Formatter, itmNew))
             Next
+            ' A header click's sorter would insert the row in sorted place; without it the row is appended.
+            Me.ListViewItemSorter = Nothing
             Me.Items.Add(itmNew)
             ' New rows are always appended, so the pending index is the last position. ToDataTable
             ' and DeleteItem depend on this.

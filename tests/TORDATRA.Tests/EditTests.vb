@@ -69,6 +69,7 @@ Public Class EditTests
     <Fact> Public Sub NewRowIsAcceptedOnceCells0124HoldValues()
         Using f = TesterTests.Cargar()
             Dim lv = List(f)
+            GetType(ListView).GetMethod("OnColumnClick", Instance).Invoke(lv, {New ColumnClickEventArgs(1)})
             CType(f.Controls("btn_Add"), Button).PerformClick()
             TypeInto(lv, 6, 0, "7")
             TypeInto(lv, 6, 1, "7")
@@ -83,6 +84,7 @@ Public Class EditTests
             Assert.False(lv.ItemNoFinalizado)
             Assert.Equal(-1, lv.Items(6).ImageIndex)
             Assert.True(lv.IsModified)
+            Assert.Equal(7, lv.ToDataTable().Rows.Count)
         End Using
     End Sub
 
