@@ -1308,7 +1308,7 @@ Public Class TORDATRAListView
         Dim dt As New DataTable
         If Not ItemKeyColumnName = "" Then
             If Not dt.Columns.Contains(ItemKeyColumnName + "_ItemKey") Then
-                dt.Columns.Add(ItemKeyColumnName + "_ItemKey")
+                dt.Columns.Add(ItemKeyColumnName + "_ItemKey", GetType(Object))
             End If
         End If
         For j As Integer = 0 To Me.Columns.Count - 1

@@ -88,14 +88,18 @@ Public Class EditTests
         End Using
     End Sub
 
-    <Fact> Public Sub EditorGivenToSetColumnsCommits()
-        Using f As New Form, lv As New TORDATRAListView With {.Editable = True}
+    <Fact> Public Sub EditorGivenToSetColumnsCommitsAndAnIntegerKeyedRowComesOutModified()
+        Using f As New Form, lv As New TORDATRAListView With {.Editable = True}, dt As New DataTable
             f.Controls.Add(lv)
             f.Show()
-            lv.SetColumns({"a", "b"}, {"a", "b"}, editors:={Nothing, New TextBox})
-            lv.SetItemData("x,y")
+            dt.Columns.Add("a", GetType(Integer))
+            dt.Columns.Add("b")
+            dt.Rows.Add(104, "y")
+            lv.SetColumns({"a", "b"}, {"a", "b"}, , "a", editors:={Nothing, New TextBox})
+            lv.SetData(dt)
             TypeInto(lv, 0, 1, "z")
             Assert.Equal("z", lv(0, 1))
+            Assert.Equal(DataRowState.Modified, lv.ToDataTable(True, True).Rows(0).RowState)
         End Using
     End Sub
 

@@ -166,7 +166,7 @@ Public Class ListViewTests
         Dim dt = lv.ToDataTable(True, True)
         Assert.Equal("tres", dt.Rows(1)("name_Text"))
         Dim deleted = dt.Rows.Cast(Of DataRow).Single(Function(r) r.RowState = DataRowState.Deleted)
-        Assert.Equal("1", deleted("id_ItemKey", DataRowVersion.Original))
+        Assert.Equal(1, deleted("id_ItemKey", DataRowVersion.Original))
         Dim added = dt.Rows.Cast(Of DataRow).Single(Function(r) r.RowState = DataRowState.Added)
         Assert.Equal("nuevo", added("name"))
         Assert.Equal(2, dt.Rows.Cast(Of DataRow).Count(Function(r) r.RowState = DataRowState.Unchanged))
