@@ -1609,8 +1609,8 @@ Public Class TORDATRAListView
         Try
 
             ' The start index of -1 makes the search begin at the first item. The string is
-            ' matched as a prefix. The result is -1 when nothing matches.
-            Dim indice As Integer = FindItem(Me.Handle, cadena, TORDATRAListView.FindItemFlags.StartsWith, -1)
+            ' matched as modo says. The result is -1 when nothing matches.
+            Dim indice As Integer = FindItem(Me.Handle, cadena, modo, -1)
 
             Return indice
         Catch ex As Exception

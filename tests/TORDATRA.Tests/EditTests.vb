@@ -103,11 +103,13 @@ Public Class EditTests
         End Using
     End Sub
 
-    <Fact> Public Sub BuscarItemFindsByPrefixOrByColumnText()
+    <Fact> Public Sub BuscarItemFindsByPrefixWholeTextOrColumnText()
         Using f = TesterTests.Cargar()
             Dim lv = List(f)
             Assert.Equal(1, lv.BuscarItem("1.1", TORDATRAListView.FindItemFlags.StartsWith))
             Assert.Equal(-1, lv.BuscarItem("9", TORDATRAListView.FindItemFlags.StartsWith))
+            Assert.Equal(1, lv.BuscarItem("1.10 €", TORDATRAListView.FindItemFlags.FullString))
+            Assert.Equal(-1, lv.BuscarItem("1", TORDATRAListView.FindItemFlags.FullString))
             Assert.Equal(2, lv.BuscarItem("C", 2))
             Assert.Equal(-1, lv.BuscarItem("c", 2))
             Assert.Throws(Of Exception)(Function() lv.BuscarItem("C", 20))
