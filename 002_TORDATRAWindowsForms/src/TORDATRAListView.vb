@@ -346,6 +346,7 @@ Public Class TORDATRAListView
     ''' </summary>
     ''' <remarks></remarks>
     Public Overloads Sub Clear()
+        If _Editing Then FinalizarEdicion(False)
         MyBase.Clear()
         ItemKeyColumnName = ""
     End Sub
@@ -855,8 +856,8 @@ Public Class TORDATRAListView
     ''' <remarks>No elimina la estructura de columnas</remarks>
     Public Sub ItemsClear()
         Dim teniaHs As Boolean = HasVerticalScroll(Me)
-        Me.Items.Clear()
         If _Editing Then FinalizarEdicion(False)
+        Me.Items.Clear()
         ' Clearing the items also drops any pending new row and the remembered selection.
         _NewItemIndex = -1
         _SelectedItemIndex = -1

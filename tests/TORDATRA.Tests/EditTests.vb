@@ -46,6 +46,14 @@ Public Class EditTests
             picker.Value = #1/2/2030#
             PressEnter(picker)
             Assert.Equal(#1/2/2030#, lv.CellValue(3, 4))
+            Edit(lv, 1, 1).Text = "8"
+            lv.ItemsClear()
+            Assert.Empty(lv.Items)
+            CType(f.Controls("Button1"), Button).PerformClick()
+            Edit(lv, 1, 1).Text = "8"
+            CType(f.Controls("Button1"), Button).PerformClick()
+            Assert.Equal(6, lv.Items.Count)
+            Assert.DoesNotContain(lv.Controls.Cast(Of Control), Function(c) c.Visible)
         End Using
     End Sub
 
