@@ -55,10 +55,10 @@ Public Class TORDATRADataFormat
                         Return Format(CDate(OriginalText), CustomFormat)
                     Case DataType.Numerico
                         If IsNumeric(OriginalText) Then
-                            ' Double is used only when the text holds the UI culture's decimal
+                            ' Double is used only when the text holds the culture's decimal
                             ' separator; with "." as separator, "3.75" goes through CDbl and "12"
                             ' through CLng.
-                            If InStr(CStr(OriginalText), Threading.Thread.CurrentThread.CurrentUICulture.NumberFormat.NumberDecimalSeparator) > 0 And Threading.Thread.CurrentThread.CurrentUICulture.NumberFormat.NumberDecimalSeparator.Length > 0 Then
+                            If InStr(CStr(OriginalText), Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator) > 0 And Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator.Length > 0 Then
                                 Return Format(CDbl(OriginalText), CustomFormat)
                             Else
                                 Return Format(CLng(OriginalText), CustomFormat)

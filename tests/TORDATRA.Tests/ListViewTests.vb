@@ -97,6 +97,10 @@ Public Class ListViewTests
         Dim numero As New TORDATRADataFormat("0.0") With {.Type = TORDATRADataFormat.DataType.Numerico}
         Assert.Equal("2.5", numero.ApplyFormat("2.5"))
         Assert.Equal("12.0", numero.ApplyFormat("12"))
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+        Assert.Equal("2,5", numero.ApplyFormat(2.5D))
+        Threading.Thread.CurrentThread.CurrentCulture = culture
         Assert.Equal("abc", numero.ApplyFormat("abc"))
         Assert.Equal("abc", New TORDATRADataFormat().ApplyFormat("abc"))
         Dim transformer As New TORDATRADataFormat With {.DataTransformer = Function(v) CStr(CInt(v) * 2)}
