@@ -35,8 +35,8 @@ Public Class TORDATRAListView
     End Enum
     <StructLayout(LayoutKind.Sequential)> _
         Private Structure NMHDR
-        Friend hWndFrom As Integer
-        Friend idfrom As Integer
+        Friend hWndFrom As IntPtr
+        Friend idfrom As IntPtr
         Friend code As Integer
         Public Shared Function GetNotificationHeader(ByVal m As System.Windows.Forms.Message) As NMHDR
             ' For any other message the returned structure is all zeros, so code must not read it
@@ -52,7 +52,7 @@ Public Class TORDATRAListView
         Friend hdr As NMHDR
         Friend iItem As Integer
         Friend iButton As Integer
-        Friend lPtrHDItem As Integer
+        Friend lPtrHDItem As IntPtr
         Public Shared Function GetNotificationHeader(ByVal m As System.Windows.Forms.Message) As NMHEADER
             If OCM_NOTIFY = m.Msg OrElse WindowMessages.WM_NOTIFY = m.Msg Then
                 Return CType(m.GetLParam(GetType(NMHEADER)), NMHEADER)

@@ -190,6 +190,21 @@ Public Class ListViewTests
         Assert.Equal({"dos", "tres", "uno"}, Texts(lv, 1))
     End Sub
 
+    <Fact> Public Sub HeaderTrackStartIsRefusedWhileAllowColumnResizeIsFalse()
+        Dim lv = List()
+        lv.CreateControl()
+        lv.AllowColumnResize = False
+        ' NMHDR as Windows lays it out in this process: hwndFrom, idFrom, then code HDN_BEGINTRACK.
+        Dim nmhdr = Runtime.InteropServices.Marshal.AllocHGlobal(IntPtr.Size * 3)
+        Runtime.InteropServices.Marshal.WriteIntPtr(nmhdr, lv.Handle)
+        Runtime.InteropServices.Marshal.WriteIntPtr(nmhdr, IntPtr.Size, IntPtr.Zero)
+        Runtime.InteropServices.Marshal.WriteInt32(nmhdr, IntPtr.Size * 2, -326)
+        Dim args = New Object() {Message.Create(lv.Handle, &H4E, IntPtr.Zero, nmhdr)}
+        GetType(TORDATRAListView).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lv, args)
+        Runtime.InteropServices.Marshal.FreeHGlobal(nmhdr)
+        Assert.Equal(New IntPtr(1), CType(args(0), Message).Result)
+    End Sub
+
     <Fact> Public Sub DataSetCellsByTableRowAndColumnIndexOrName()
         Dim ds As New TORDATRA.Data.TORDATRADataSet
         Dim t = ds.Tables.Add("t")
