@@ -158,6 +158,7 @@ Private Sub GetBBDDObjects(ByRef Conn As Object, ByRef Comm As Object, ByRef Ada
                 End Select
         End Select
     Catch ex As Exception
+        Throw
     End Try
 End Sub
 #End Region
@@ -182,8 +183,10 @@ Public Function Exec(ByVal Sentencia As String) As DataSet
             Conn.dispose()
             Return DS
         Catch ex As Exception
-            If Conn.State <> ConnectionState.Closed Then Conn.close()
-            Conn.dispose()
+            If Not Conn Is Nothing Then
+                If Conn.State <> ConnectionState.Closed Then Conn.close()
+                Conn.dispose()
+            End If
             ex.Source = "Cls_MD_BBDD"
             Throw ex
         End Try
@@ -237,8 +240,10 @@ Public Function Exec(ByVal Sentencias() As String, Optional ByVal transactional 
             If transactional Then Tran.dispose()
             Return DSRes
         Catch ex As Exception
-            If Conn.State <> ConnectionState.Closed Then Conn.close()
-            Conn.dispose()
+            If Not Conn Is Nothing Then
+                If Conn.State <> ConnectionState.Closed Then Conn.close()
+                Conn.dispose()
+            End If
             ex.Source = "Cls_MD_BBDD"
             Throw ex
         End Try
@@ -266,8 +271,10 @@ Public Function GetSchema(ByVal DBobject As DBObjectType, ByVal restrictions() A
         End If
         Return DT
     Catch ex As Exception
-        If Conn.State <> ConnectionState.Closed Then Conn.close()
-        Conn.dispose()
+        If Not Conn Is Nothing Then
+            If Conn.State <> ConnectionState.Closed Then Conn.close()
+            Conn.dispose()
+        End If
         Return Nothing
     End Try
 End Function
@@ -294,8 +301,10 @@ End Function
                 Conn1.dispose()
                 Return DS
             Catch ex As Exception
-                If Conn1.State <> ConnectionState.Closed Then Conn1.close()
-                Conn1.dispose()
+                If Not Conn1 Is Nothing Then
+                    If Conn1.State <> ConnectionState.Closed Then Conn1.close()
+                    Conn1.dispose()
+                End If
                 ex.Source = "Cls_MD_BBDD"
                 Throw ex
             End Try
