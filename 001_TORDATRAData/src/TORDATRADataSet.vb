@@ -12,10 +12,10 @@ Public Class TORDATRADataSet : Inherits DataSet
             End Try
         End Get
         Set(ByVal Value As Object)
-            ' Failed writes are dropped silently, including type or constraint errors.
             Try
                 Tables(table).Rows(row).Item(column) = Value
             Catch ex As Exception
+                Throw
             End Try
         End Set
     End Property
@@ -33,6 +33,7 @@ Public Class TORDATRADataSet : Inherits DataSet
             Try
                 Me.Data(Tables.IndexOf(table), row, column) = Value
             Catch ex As Exception
+                Throw
             End Try
         End Set
     End Property
@@ -50,6 +51,7 @@ Public Class TORDATRADataSet : Inherits DataSet
             Try
                 Me.Data(Tables.IndexOf(table), row, Tables(Tables.IndexOf(table)).Columns.IndexOf(column)) = Value
             Catch ex As Exception
+                Throw
             End Try
         End Set
     End Property
@@ -66,6 +68,7 @@ Public Class TORDATRADataSet : Inherits DataSet
             Try
                 Me.Data(table, row, Tables(table).Columns.IndexOf(column)) = Value
             Catch ex As Exception
+                Throw
             End Try
         End Set
     End Property

@@ -217,8 +217,8 @@ Public Class ListViewTests
         Assert.Null(ds(0, 5, 0))
         Assert.Null(ds(0, 0, "zz"))
         ds("t", 0, 0) = 5
-        ds(0, 0, "n") = "not a number"
-        ds(3, 0, 0) = 1
+        Assert.ThrowsAny(Of ArgumentException)(Sub() ds(0, 0, "n") = "not a number")
+        Assert.ThrowsAny(Of IndexOutOfRangeException)(Sub() ds(3, 0, 0) = 1)
         Assert.Equal(5, ds("t", 0, "n"))
     End Sub
 End Class
