@@ -40,6 +40,7 @@ Public Class Form1
         combo.Items.Add("C")
         combo.Items.Add("D")
         combo.Items.Add("E")
+        combo.Items.Add("F")
         combo.DropDownStyle = ComboBoxStyle.DropDownList
         combo.SelectedIndex = 0
 
@@ -68,6 +69,7 @@ Public Class Form1
         Dim f As New ExportData
         f.Data = dt
         f.ShowDialog()
+        f.Dispose()
     End Sub
 
     Private Sub btn_Add_Click(sender As Object, e As EventArgs) Handles btn_Add.Click
