@@ -980,14 +980,14 @@ Public Class TORDATRAListView
             _ControlEditor = Nothing
         End If
         Dim Finalizada As Boolean
-        ' An edit on an existing row counts as a change at once. An edit on the pending new row
-        ' asks the handler through the ByRef Finalizada. If it stays False, the row keeps image 2
-        ' and remains pending.
+        ' An edit on an existing row counts as a change at once, unless it was cancelled. An edit on
+        ' the pending new row asks the handler through the ByRef Finalizada. If it stays False, the
+        ' row keeps image 2 and remains pending.
         If _SubItemEditado.ItemIndex <> _NewItemIndex Then
             'CAMBIAR EL ICONO DEL ITEM EDITADO
             Me.Items(_SubItemEditado.ItemIndex).ImageIndex = -1
-            p_IsModified = True
-            If Not ItemKeyColumnName = "" Then
+            p_IsModified = p_IsModified Or Not cancelada
+            If Not ItemKeyColumnName = "" And Not cancelada Then
                 ' Only rows with an ItemKey can be traced for updates. Without a key column, edits
                 ' change only the list.
                 TraceEdition(_SubItemEditado.ItemIndex)
