@@ -1444,9 +1444,9 @@ Public Class TORDATRAListView
         End Try
     End Sub
     Private Sub ImprimirDocumento(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintEventArgs)
-        ' Pages are items divided by lines per page, plus one. Example: 40 items at 29 lines give
-        ' 2 pages. An empty list gives 0 pages, and nothing is drawn.
-        _NumPaginas = Me.Items.Count \ _LineasXPagina + 1
+        ' Pages are items divided by lines per page, rounded up. Example: 40 or 58 items at 29 lines
+        ' give 2 pages. An empty list gives 0 pages, and nothing is drawn.
+        _NumPaginas = (Me.Items.Count + _LineasXPagina - 1) \ _LineasXPagina
         If Me.Items.Count = 0 Then
             _NumPaginas = 0
         End If
