@@ -1597,7 +1597,9 @@ Public Class TORDATRAListView
             End If
 
         End If
-
+        For Each recurso As IDisposable In New IDisposable() {FTitulo, FSubTitulo, FCuerpo, FPieMenor, FPie, brush, brushInvert, lapicero, lapicero2}
+            recurso.Dispose()
+        Next
     End Sub
 #End Region
 #Region "Funciones Públicas"
