@@ -1301,7 +1301,7 @@ Public Class TORDATRAListView
             End If
             Return dt
         Catch ex As Exception
-            Return Nothing
+            Throw
         End Try
     End Function
     Private Function GetDataTableStructure(ByVal addTextColumn As Boolean) As DataTable
@@ -1440,7 +1440,7 @@ Public Class TORDATRAListView
                 ppd.ShowDialog(Me)
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
     Private Sub ImprimirDocumento(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintEventArgs)
