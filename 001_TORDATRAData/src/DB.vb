@@ -197,7 +197,6 @@ Public Function Exec(ByVal Sentencia As String) As DataSet
     End If
 End Function
 Public Function Exec(ByVal Sentencias() As String, Optional ByVal transactional As Boolean = False) As DataSet()
-    Dim DS As New DataSet
     Dim DSRes(Sentencias.Length - 1) As DataSet
     Dim Tran As Object = Nothing
     Dim Conn As Object = Nothing
@@ -280,30 +279,29 @@ Public Function GetSchema(ByVal DBobject As DBObjectType, ByVal restrictions() A
 End Function
 #End Region
     Public Function ExecSP(ByVal Procedimiento As String, ByVal Parametros As Hashtable) As DataSet
-        Dim Conn As New OdbcConnection
         Dim DS As New DataSet
-        Dim Conn1 As Object = Nothing
-        Dim Comm1 As Object = Nothing
-        Dim Adap1 As Object = Nothing
+        Dim Conn As Object = Nothing
+        Dim Comm As Object = Nothing
+        Dim Adap As Object = Nothing
         If _ConnStringLista And DBType <> BBDDType.None Then
             Try
-                Call GetBBDDObjects(Conn1, Comm1, Adap1)
-                Comm1.CommandType = CommandType.StoredProcedure
-                Comm1.Commandtext = Procedimiento
+                Call GetBBDDObjects(Conn, Comm, Adap)
+                Comm.CommandType = CommandType.StoredProcedure
+                Comm.Commandtext = Procedimiento
                 Dim Param As DictionaryEntry
                 For Each Param In Parametros
-                    Comm1.Parameters.Add(Param.Key, Param.Value)
+                    Comm.Parameters.Add(Param.Key, Param.Value)
                 Next
-                Conn1.open()
-                Adap1.SelectCommand = Comm1
-                Adap1.Fill(DS)
-                If Conn1.State <> ConnectionState.Closed Then Conn1.close()
-                Conn1.dispose()
+                Conn.open()
+                Adap.SelectCommand = Comm
+                Adap.Fill(DS)
+                If Conn.State <> ConnectionState.Closed Then Conn.close()
+                Conn.dispose()
                 Return DS
             Catch ex As Exception
-                If Not Conn1 Is Nothing Then
-                    If Conn1.State <> ConnectionState.Closed Then Conn1.close()
-                    Conn1.dispose()
+                If Not Conn Is Nothing Then
+                    If Conn.State <> ConnectionState.Closed Then Conn.close()
+                    Conn.dispose()
                 End If
                 ex.Source = "Cls_MD_BBDD"
                 Throw ex
