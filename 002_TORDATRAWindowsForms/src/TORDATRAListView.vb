@@ -115,7 +115,6 @@ Public Class TORDATRAListView
     Private _NewItemIndex As Integer = -1
     Private _EditingItemIndex As Integer = -1
     Private _drPatron As DataRow = Nothing
-    Private Shared pTRUE As IntPtr
     Private _hsUpdate As New Hashtable
     Private _hsDelete As New Hashtable
 #End Region
@@ -554,8 +553,7 @@ Public Class TORDATRAListView
             Dim teniaVScroll As Boolean
             Dim itm As TORDATRAListViewItem()
             Dim oItmSubM As TORDATRAListViewSubItem
-            Dim oItestm() As TORDATRAListViewSubItem
-            Dim tabAux As DataTable
+            Dim oItmSubs() As TORDATRAListViewSubItem
             Dim rowAux As DataRow
             Dim oColhAux As TORDATRAColumnHeader
 
@@ -566,8 +564,7 @@ Public Class TORDATRAListView
             oItmSubM = Nothing
             ' One slot per column after the first, because SubItems(0) is the item's own text.
             ' Example: 4 columns need 3 extra subitems.
-            ReDim oItestm(Me.Columns.Count - 2)
-            tabAux = tabla
+            ReDim oItmSubs(Me.Columns.Count - 2)
             Dim i As Integer
 
             ' Loading new data resets the modified flag. Only later finished edits set it again.
@@ -580,7 +577,7 @@ Public Class TORDATRAListView
                         rowAux = tabla.Rows(i)
                         ' The same array is reused for every row. It is cleared so a column
                         ' without a value does not inherit the previous row's subitem.
-                        Array.Clear(oItestm, 0, oItestm.Length)
+                        Array.Clear(oItmSubs, 0, oItmSubs.Length)
                         itm(i) = New TORDATRAListViewItem()
                         If Not ItemKeyColumnName = "" Then
                             ' The current version of a deleted row cannot be read, so deleted rows
@@ -615,14 +612,14 @@ Public Class TORDATRAListView
                             If j = 0 Then
                                 oItmSubM = New TORDATRAListViewSubItem(key, val, oColhAux.Formatter, itm(i))
                             Else
-                                oItestm(j - 1) = New TORDATRAListViewSubItem(key, val, oColhAux.Formatter, itm(i))
+                                oItmSubs(j - 1) = New TORDATRAListViewSubItem(key, val, oColhAux.Formatter, itm(i))
                             End If
 
                         Next
                         ' Replacing subitem 0 rather than adding keeps the item at exactly one
                         ' subitem per column.
                         itm(i).SubItems(0) = oItmSubM
-                        itm(i).SubItems.AddRange(oItestm)
+                        itm(i).SubItems.AddRange(oItmSubs)
                         itm(i).ItemDataSource = rowAux
                     Next
                     Me.Items.AddRange(itm)
@@ -723,7 +720,7 @@ Public Class TORDATRAListView
     ''' <param name="ItemIndex"></param>
     ''' <remarks>No se pueden modificar los datos del bind y se perderían los datos que no se escribieran. No debe utilizarse si se tiene los datos en un DataTable</remarks>
     Public Sub SetItemData(ByVal Data() As Object, Optional ByVal ItemIndex As Integer = -1)
-        Dim teniaHS As Boolean = HasVerticalScroll(Me)
+        Dim teniaVScroll As Boolean = HasVerticalScroll(Me)
         Dim subI() As TORDATRAListViewSubItem
         ReDim subI(Me.Columns.Count - 1)
         Dim header As TORDATRAColumnHeader
@@ -747,7 +744,7 @@ Public Class TORDATRAListView
         Next
         itmNew.SubItems.AddRange(subI)
         If ItemIndex = -1 Then Me.Items.Add(itmNew)
-        Me.MantenerColumnas(teniaHS)
+        Me.MantenerColumnas(teniaVScroll)
     End Sub
     ''' <summary>
     ''' Añade o actualiza el valor de un Item del grid con un DataRow 
@@ -758,7 +755,7 @@ Public Class TORDATRAListView
     ''' <remarks>No se pueden modificar los datos del bind y se perderían los datos que no se escribieran. No debe utilizarse si se tiene los datos en un DataTable</remarks>
     Public Sub SetItemData(ByVal Data As DataRow, Optional ByVal ItemIndex As Integer = -1)
 
-        Dim teniaHS As Boolean = HasVerticalScroll(Me)
+        Dim teniaVScroll As Boolean = HasVerticalScroll(Me)
         Dim subI() As TORDATRAListViewSubItem
         ReDim subI(Me.Columns.Count - 1)
         Dim header As TORDATRAColumnHeader
@@ -779,7 +776,7 @@ Public Class TORDATRAListView
         Next
         itmNew.SubItems.AddRange(subI)
         If ItemIndex = -1 Then Me.Items.Add(itmNew)
-        Me.MantenerColumnas(teniaHS)
+        Me.MantenerColumnas(teniaVScroll)
     End Sub
     ''' <summary>
     ''' Añade un nuevo item vacío para introducción de datos
@@ -789,7 +786,7 @@ Public Class TORDATRAListView
         ' Only one pending new row may exist at a time. With finalizado True, the row is appended
         ' but not marked pending, so it counts as a finished row.
         If Me.Editable And _NewItemIndex = -1 Then
-            Dim teniaHS As Boolean = HasVerticalScroll(Me)
+            Dim teniaVScroll As Boolean = HasVerticalScroll(Me)
             Dim itmNew As New TORDATRAListViewItem()
             Dim header As TORDATRAColumnHeader
             itmNew.ImageIndex = 2
@@ -807,7 +804,7 @@ Public Class TORDATRAListView
             ' and DeleteItem depend on this.
             If Not finalizado Then _NewItemIndex = Me.Items.Count - 1
             itmNew.Selected = True
-            Me.MantenerColumnas(teniaHS)
+            Me.MantenerColumnas(teniaVScroll)
         End If
     End Sub
     ''' <summary>
@@ -819,7 +816,7 @@ Public Class TORDATRAListView
 
         ' Deletion is ignored while a cell is being edited, because the edit holds the row index.
         If Not _Editing Then
-            Dim teniaHs As Boolean = HasVerticalScroll(Me)
+            Dim teniaVScroll As Boolean = HasVerticalScroll(Me)
             If Not ItemKeyColumnName = "" Then
                 ' The pending new row has no stored counterpart, so it is removed without going
                 ' into the deletion trace.
@@ -847,7 +844,7 @@ Public Class TORDATRAListView
             ' Deleting clears the remembered selection, so the next selection change does not
             ' restore an icon on a shifted index.
             _SelectedItemIndex = -1
-            Me.MantenerColumnas(teniaHs)
+            Me.MantenerColumnas(teniaVScroll)
         End If
     End Sub
     ''' <summary>
@@ -855,13 +852,13 @@ Public Class TORDATRAListView
     ''' </summary>
     ''' <remarks>No elimina la estructura de columnas</remarks>
     Public Sub ItemsClear()
-        Dim teniaHs As Boolean = HasVerticalScroll(Me)
+        Dim teniaVScroll As Boolean = HasVerticalScroll(Me)
         If _Editing Then FinalizarEdicion(False)
         Me.Items.Clear()
         ' Clearing the items also drops any pending new row and the remembered selection.
         _NewItemIndex = -1
         _SelectedItemIndex = -1
-        Me.MantenerColumnas(teniaHs)
+        Me.MantenerColumnas(teniaVScroll)
     End Sub
     ''' <summary>
     ''' Cambia las propiedades de una celda (Valor concreto en un item y en una columna)
@@ -1082,7 +1079,6 @@ Public Class TORDATRAListView
 #End Region
 #Region "Control de eventos"
     Private Sub TORDATRAListView_ColumnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles Me.ColumnClick
-        Dim ItemAntiguo As ListViewItem = Nothing
         ' Sorting is blocked during an edit or while a new row is pending. Both store row indexes
         ' (_SubItemEditado, _NewItemIndex) that a sort would make point at other rows.
         If Not _Editing And _NewItemIndex = -1 Then
@@ -1113,7 +1109,6 @@ Public Class TORDATRAListView
         Dim control As TORDATRAColumnHeader
         If e.Clicks = 1 AndAlso e.Button = System.Windows.Forms.MouseButtons.Right AndAlso Me.Editable Then
             Dim evtAux As TORDATRAListViewEventArgs
-            Dim p As Point
             If _Editing Then FinalizarEdicion(False)
             _SubItemEditado = GetListViewSubItem(Me, New Point(e.X, e.Y))
             If _SubItemEditado.SubItemIndex <> -1 AndAlso _SubItemEditado.ItemIndex <> Me.SelectedItems(0).Index Then
@@ -1380,7 +1375,7 @@ Public Class TORDATRAListView
     Private _Titulo As String
     Private _SubTitulo As String
     Private _Pie As String
-    Private _CopyRigth As String
+    Private _CopyRight As String
     Private _Pagina As String
     Private _BmpLogo As Bitmap
     Private _LineasXPagina As Integer
@@ -1410,7 +1405,7 @@ Public Class TORDATRAListView
             _Titulo = txtTitulo
             _SubTitulo = txtSubTitulo
             _BmpLogo = logo
-            _CopyRigth = txtCopyRight
+            _CopyRight = txtCopyRight
             _Pagina = txtPagina
             _HasPie = Not txtPie = ""
             ' The footer text adds 2 to the rows per page: 31 instead of 29.
@@ -1524,7 +1519,7 @@ Public Class TORDATRAListView
                 If AnchosC(i) > 0 Then
                     g.FillRectangle(brush, desp, comienzoY, AnchosC(i), altoItem)
                     g.DrawRectangle(lapicero2, desp, comienzoY, AnchosC(i), altoItem)
-                    g.DrawString(Me.Columns.Item(i).Text, FCuerpo, brushInvert, CSng(desp + (AnchosC(i) / 2) - (sSize.Width / 2)), comienzoY + +espaciador)
+                    g.DrawString(Me.Columns.Item(i).Text, FCuerpo, brushInvert, CSng(desp + (AnchosC(i) / 2) - (sSize.Width / 2)), comienzoY + espaciador)
                     desp = desp + AnchosC(i)
                 End If
 
@@ -1542,7 +1537,7 @@ Public Class TORDATRAListView
 
 
             ' The last item on the page is capped at the last item in the list.
-            itemFin = _ItemIni + +_LineasXPagina - 1
+            itemFin = _ItemIni + _LineasXPagina - 1
             If _ItemIni + _LineasXPagina - 1 > Items.Count - 1 Then
                 itemFin = Items.Count - 1
             End If
@@ -1582,7 +1577,7 @@ Public Class TORDATRAListView
             End If
 
             comienzoY = pagY - (altoItem * 3) - espaciadorItems
-            g.DrawString(_CopyRigth & Date.Today.Year, FPieMenor, brush, 35, CSng(comienzoY))
+            g.DrawString(_CopyRight & Date.Today.Year, FPieMenor, brush, 35, CSng(comienzoY))
 
             Dim texPag As String = (_Pagina & _PagActual & "/" & _NumPaginas)
             sSize = g.MeasureString(texPag, FPieMenor)
@@ -1613,9 +1608,7 @@ Public Class TORDATRAListView
 
             ' The start index of -1 makes the search begin at the first item. The string is
             ' matched as modo says. The result is -1 when nothing matches.
-            Dim indice As Integer = FindItem(Me.Handle, cadena, modo, -1)
-
-            Return indice
+            Return FindItem(Me.Handle, cadena, modo, -1)
         Catch ex As Exception
             Throw New Exception("Error en la búsqueda de item")
         End Try
@@ -1672,8 +1665,7 @@ Public Class TORDATRAListView
         Dim lvFindInfo As LVFINDINFO = New LVFINDINFO
         lvFindInfo.flags = flags
         lvFindInfo.psz = buscar
-        Dim core As Integer = SendMessageLVFIND(hWnd, LVM_FINDITEM, iStart, lvFindInfo)
-        Return core
+        Return SendMessageLVFIND(hWnd, LVM_FINDITEM, iStart, lvFindInfo)
     End Function
     <DllImport("user32.dll", EntryPoint:="SendMessage")> _
     Private Shared Function SendMessageLVFIND(ByVal hWnd As IntPtr, ByVal msg As Integer, ByVal iStart As Integer, ByRef plvfi As LVFINDINFO) As Integer
@@ -1708,10 +1700,8 @@ Public Class TORDATRAListView
     ''' child window.
     ''' </summary>
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
-        Dim useDefault As Boolean = True
         Dim evt As NMHDR
         Dim nmh As NMHEADER
-        Dim control As Boolean
         Dim handledEvent As Boolean
         Try
 
@@ -1764,7 +1754,7 @@ Public Class TORDATRAListView
 #Region "Métodos de obtención de posiciones"
 
 
-    'Devuelve las coordenadas del subItem de un Item que se encuentre contenigo en un punto del objeto TORDATRAListViewListView
+    'Devuelve las coordenadas del subItem de un Item que se encuentre contenigo en un punto del objeto TORDATRAListView
     Private Function GetListViewSubItem(ByVal lv As TORDATRAListView, ByVal pt As Point) As ClickedSubItem
         Dim item As ListViewItem = lv.GetItemAt(pt.X, pt.Y)
         Dim colIdx As Integer = -1
@@ -1786,7 +1776,6 @@ Public Class TORDATRAListView
                 subitem = item.SubItems(0)
 
             Else
-                Dim res As Integer
                 For i As Integer = 1 To item.SubItems.Count - 1
                     subitem = item.SubItems(i)
                     rc = New RECT
@@ -1795,7 +1784,7 @@ Public Class TORDATRAListView
                     ' LVM_FIRST + 56 is LVM_GETSUBITEMRECT. On input rc.top carries the subitem
                     ' index and rc.left = 0 asks for the bounds. Subitem 0 would return the whole
                     ' row, which is why the loop starts at 1.
-                    res = SendMessage(lv.Handle, LVM_FIRST + 56, item.Index, rc)
+                    SendMessage(lv.Handle, LVM_FIRST + 56, item.Index, rc)
                     ' A click to the left of subitem 1 lies in column 0. This relies on display
                     ' order matching index order, which Formatear keeps by turning off column
                     ' reordering.
@@ -1843,7 +1832,7 @@ Public Class TORDATRAListView
         Dim rc As RECT = New RECT
         rc.top = subItemIndex + r
         rc.left = 0
-        Dim res As Integer = SendMessage(lv.Handle, LVM_FIRST + 56, itemRc.Index, rc)
+        SendMessage(lv.Handle, LVM_FIRST + 56, itemRc.Index, rc)
         If firstColumn Then
             rc.left = rc.left - Me.Columns(0).Width
             rc.right = rc.left + Me.Columns(0).Width
