@@ -89,7 +89,6 @@ Public Class TORDATRAColumnHeader
     ''' </summary>
     Public Delegate Sub EditorAbandonadoEventHandler(ByVal Columna As TORDATRAColumnHeader, ByVal Editor As Object)
     Public Event EditorAbandonado As EditorAbandonadoEventHandler
-    Private p_CustomFormat As String
     Private Sub AbandonarEditor(ByVal sender As Object, ByVal e As System.EventArgs)
         RaiseEvent EditorAbandonado(Me, p_Editor)
     End Sub

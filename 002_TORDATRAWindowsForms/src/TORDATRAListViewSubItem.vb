@@ -9,8 +9,8 @@ Public Class ColumnSizeEventArgs
     ''' <summary>
     ''' Button codes 0, 1 and 2 map to Left, Right and Middle; any other number gives None.
     ''' </summary>
-    Public Sub New(ColumIndex As Integer, button As Integer)
-        Me._columnIndex = ColumIndex
+    Public Sub New(ColumnIndex As Integer, button As Integer)
+        Me._columnIndex = ColumnIndex
         Select Case button
             Case 0
                 Me._button = System.Windows.Forms.MouseButtons.Left
@@ -84,19 +84,19 @@ Public Class TORDATRAListViewSubItem
 
     Public ReadOnly Property ColumnIndex As Integer
         Get
-            Dim ownerProity As FieldInfo
+            Dim ownerField As FieldInfo
             Const bnd As BindingFlags = BindingFlags.GetField Or _
                                         BindingFlags.NonPublic Or _
                                         BindingFlags.Instance
 
             ' ListViewSubItem exposes no public link to its row, so its non-public "owner" field
             ' is read by reflection.
-            ownerProity = Me.GetType().GetField("owner", bnd)
+            ownerField = Me.GetType().GetField("owner", bnd)
 
             ' The owner must be a TORDATRAListViewItem, not just any ListViewItem the constructor
             ' accepts; IndexOf gives -1 if this cell is not in the row's SubItems.
-            Dim _objectList As TORDATRAListViewItem = ownerProity.GetValue(Me)
-            Return _objectList.SubItems.IndexOf(Me)
+            Dim ownerItem As TORDATRAListViewItem = ownerField.GetValue(Me)
+            Return ownerItem.SubItems.IndexOf(Me)
 
 
         End Get
@@ -104,28 +104,28 @@ Public Class TORDATRAListViewSubItem
 
     Public ReadOnly Property ItemOwner As TORDATRAListViewItem
         Get
-            Dim ownerProity As FieldInfo
+            Dim ownerField As FieldInfo
             Const bnd As BindingFlags = BindingFlags.GetField Or _
                                         BindingFlags.NonPublic Or _
                                         BindingFlags.Instance
 
-            ownerProity = Me.GetType().GetField("owner", bnd)
+            ownerField = Me.GetType().GetField("owner", bnd)
 
-            Return ownerProity.GetValue(Me)
+            Return ownerField.GetValue(Me)
 
         End Get
     End Property
     Public ReadOnly Property ListView As TORDATRAListView
         Get
-            Dim ownerProity As FieldInfo
+            Dim ownerField As FieldInfo
             Const bnd As BindingFlags = BindingFlags.GetField Or _
                                         BindingFlags.NonPublic Or _
                                         BindingFlags.Instance
 
-            ownerProity = Me.GetType().GetField("owner", bnd)
+            ownerField = Me.GetType().GetField("owner", bnd)
 
-            Dim _objectList As TORDATRAListViewItem = ownerProity.GetValue(Me)
-            Return _objectList.ListView
+            Dim ownerItem As TORDATRAListViewItem = ownerField.GetValue(Me)
+            Return ownerItem.ListView
         End Get
     End Property
     Public Property Formatter As TORDATRADataFormat
