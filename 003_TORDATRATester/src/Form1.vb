@@ -4,7 +4,7 @@ Public Class Form1
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         Dim dt As New DataTable
-        Dim f As New TORDATRADataFormat
+        Dim f As TORDATRADataFormat
         Dim combo As New ComboBox
         dt.Columns.Add("Columna1")
         dt.Columns.Add("Columna2")
@@ -64,7 +64,7 @@ Public Class Form1
         Me.TordatraListView1.AjustarColumnas()
     End Sub
 
-    Private Sub Button3_Click(sender As Object, e As EventArgs) Handles btn_export.Click
+    Private Sub btn_export_Click(sender As Object, e As EventArgs) Handles btn_export.Click
         Dim dt = Me.TordatraListView1.ToDataTable()
         Dim f As New ExportData
         f.Data = dt
@@ -92,9 +92,8 @@ Public Class Form1
     End Sub
 
     Private Sub TordatraListView1_EdicionNewItemFinalizada(sender As Object, ByRef Finalizada As Boolean) Handles TordatraListView1.EdicionNewItemFinalizada
-        Dim i = DirectCast(sender, TORDATRAListView)
-        Dim index = i.NewItemIndex
-        Dim it As TORDATRAListViewItem = i.Items(index)
+        Dim lv = DirectCast(sender, TORDATRAListView)
+        Dim it As TORDATRAListViewItem = lv.Items(lv.NewItemIndex)
         ' A new row counts as finished only when subitems 0, 1, 2 and 4 hold values; index 3 is
         ' never checked. And evaluates all four casts.
         Finalizada = Not IsNothing(CType(it.SubItems(0), TORDATRAListViewSubItem).Value) And _
